@@ -107,6 +107,7 @@ Public Class DockerPP
 
         Me.CorelPP = paint
         originalBackgroundButtonColor = New SolidColorBrush(CType(System.Windows.Media.ColorConverter.ConvertFromString("#FFDDDDDD"), System.Windows.Media.Color))
+        originalBackgroundColor = originalBackgroundButtonColor
         initUILang()
 
 
