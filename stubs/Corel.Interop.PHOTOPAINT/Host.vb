@@ -128,10 +128,7 @@ Public Class Document
         SizeHeight = height
         Background.SizeWidth = width
         Background.SizeHeight = height
-        For Each layer In Layers.Items
-            layer.PositionX += moveX
-            layer.PositionY += moveY
-        Next
+        Call New LayerRange(Layers, Layers.Items).Move(moveX, moveY)
     End Sub
 
 End Class
@@ -358,10 +355,7 @@ Public Class LayerRange
             Return items.Min(Function(layer) layer.PositionX)
         End Get
         Set(ByVal value As Integer)
-            Dim moveX = value - PositionX
-            For Each layer In items
-                layer.PositionX += moveX
-            Next
+            Move(value - PositionX, 0)
         End Set
     End Property
 
@@ -370,12 +364,16 @@ Public Class LayerRange
             Return items.Min(Function(layer) layer.PositionY)
         End Get
         Set(ByVal value As Integer)
-            Dim moveY = value - PositionY
-            For Each layer In items
-                layer.PositionY += moveY
-            Next
+            Move(0, value - PositionY)
         End Set
     End Property
+
+    Friend Sub Move(ByVal moveX As Integer, ByVal moveY As Integer)
+        For Each layer In items
+            layer.PositionX += moveX
+            layer.PositionY += moveY
+        Next
+    End Sub
 
     ''' <summary>
     ''' Scales each layer's size; (x, y) is the point that the host holds still, and the panel
