@@ -376,8 +376,8 @@ Public Class LayerRange
     End Sub
 
     ''' <summary>
-    ''' Scales each layer's size; (x, y) is the point that the host holds still, and the panel
-    ''' places the layers itself afterwards.
+    ''' Scales each layer's size. The host holds the point (x, y) still; this stand-in leaves the
+    ''' positions alone, since the panel places each stretched layer itself afterwards.
     ''' </summary>
     Public Sub Stretch(ByVal x As Double, ByVal y As Double, ByVal scaleX As Double, ByVal scaleY As Double)
         For Each layer In items
