@@ -743,8 +743,9 @@ Public Class DockerPP
 
 
     ''' <summary>
-    ''' Inverse of toPixels for the four supported units: 150 px at 300 dpi is 0.5 in, 12.7 mm or
-    ''' 1.27 cm. pixelMesure is Integer, so a fractional argument is rounded to a whole pixel first.
+    ''' Inverse of toPixels: 150 px at 300 dpi is 0.5 in, 12.7 mm or 1.27 cm, and any unit not
+    ''' listed is taken as inches. pixelMesure is Integer, so a fractional argument is rounded to a
+    ''' whole pixel first.
     ''' </summary>
     Public Function fromPixels(ByVal units As Integer, ByVal pixelMesure As Integer, ByVal documentResolution As Integer)
 
@@ -762,7 +763,7 @@ Public Class DockerPP
             Return (pixelMesure / documentResolution) * 2.54
 
         Else
-            Return (pixelMesure * documentResolution)
+            Return (pixelMesure / documentResolution)
         End If
 
     End Function
@@ -1846,7 +1847,7 @@ Public Class DockerPP
                 ClearStretch()
             End If
 
-            CropSizeHeight = toPixels(currentUnit, newImageSizeY.Text, CorelPP.ActiveDocument.DpiX)
+            CropSizeHeight = toPixels(currentUnit, newImageSizeY.Text, CorelPP.ActiveDocument.DpiY)
             CropSizeWidth = toPixels(currentUnit, newImageSizeX.Text, CorelPP.ActiveDocument.DpiX)
 
             newImageSizeY.BorderBrush = Brushes.DarkGray
