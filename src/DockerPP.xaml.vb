@@ -2675,7 +2675,7 @@ Public Class DockerPP
         bleedValue.Focus()
     End Sub
 
-    Private Sub bleedTypeStretch_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles StretchTypeMirror.Click
+    Private Sub StretchTypeMirror_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles StretchTypeMirror.Click
         StretchTypeBleed.IsEnabled = True
         StretchTypeMirror.IsEnabled = False
         StertchTypeOn = "MirrorOption"
