@@ -1787,9 +1787,7 @@ Public Class DockerPP
     ''' Tools are selected by numeric id through the host's script object.
     ''' </summary>
     Private Sub SetActiveTool(ByVal toolID As Integer)
-        Dim vbaScriptObject = CorelPP.CorelScript
-        vbaScriptObject.SetActiveTool(toolID)
-        vbaScriptObject = Nothing
+        CorelPP.CorelScript.SetActiveTool(toolID)
     End Sub
 
     ''' <summary>
@@ -2032,7 +2030,6 @@ Public Class DockerPP
     ''' which come from the language file.
     ''' </summary>
     Public Function ClearStretch()
-        Dim res As Boolean = False
 
         ' isError is declared outside the loops, so once the name probe throws, every later layer
         ' check in this call is skipped.
@@ -2155,7 +2152,7 @@ Public Class DockerPP
         updateCurrentImage()
         bleedValue.Focus()
 
-        Return res
+        Return False
 
     End Function
     'BLEED FUNCTION
