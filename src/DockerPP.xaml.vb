@@ -1290,7 +1290,7 @@ Public Class DockerPP
 
                     imageReSizeY.ToolTip = Prep_and_Stretch_Tooltip(6) & System.Environment.NewLine & Prep_and_Stretch_Tooltip(20) & " " & resizeHeightMin & " " & currentUnitCode & System.Environment.NewLine & Prep_and_Stretch_Tooltip(21) & " " & resizeHeightMax & " " & currentUnitCode
 
-                ElseIf CDbl(imageHeight / (imageReSizeY.Text / multiplyer)) >= 10 And CDbl(imageHeight / (imageReSizeY.Text / multiplyer)) <= 10000 Then
+                ElseIf imageHeight / (imageReSizeY.Text / multiplyer) >= 10 And imageHeight / (imageReSizeY.Text / multiplyer) <= 10000 Then
 
 
                     ' The resolution is pixel count over physical size: 3000 px at 254 mm is 3000
@@ -1395,7 +1395,7 @@ Public Class DockerPP
 
                     imageReSizeX.ToolTip = Prep_and_Stretch_Tooltip(5) & System.Environment.NewLine & Prep_and_Stretch_Tooltip(20) & " " & resizeWidthMin & " " & currentUnitCode & System.Environment.NewLine & Prep_and_Stretch_Tooltip(21) & " " & resizeWidthMax & " " & currentUnitCode
 
-                ElseIf CDbl(imageWidth / (imageReSizeX.Text / multiplyer)) >= 10 And CDbl(imageWidth / (imageReSizeX.Text / multiplyer)) <= 10000 Then
+                ElseIf imageWidth / (imageReSizeX.Text / multiplyer) >= 10 And imageWidth / (imageReSizeX.Text / multiplyer) <= 10000 Then
 
 
                     newImageResolution.Text = CInt(imageWidth / (imageReSizeX.Text / multiplyer))
